@@ -247,7 +247,7 @@ Public Class AstroClass
         ' Moon's orbital frame.
         Mondkoord(lon, 0, lon - Math.PI / 2, Math.PI / 2 - i,
                            l, b, v, r)
-        B2 = m * Math.Cos(r) * (Math.Sin(c - v) - e * Math.Sin(Al - v))
+        B2 = m * Math.Cos(r) * (Math.Sin(c - v) + e * Math.Sin(Al - v))
 
         ' 81.53 scales the Moon's term down to the Earth's much smaller reflex motion.
         Return B2 / 81.53

@@ -49,6 +49,12 @@ Public Class AstroClassTests
     End Sub
 
     <Fact>
+    Public Sub Lunar_GivesEarthReflexVelocityTowardStar()
+        Assert.Equal(0.011098, Astro.Lunar(2461030.1, 3.0, -0.4), 0.000001)
+        Assert.Equal(0.0035209, Astro.Lunar(2451545.0, 1.0, 0.2), 0.000001)
+    End Sub
+
+    <Fact>
     Public Sub HJD_CorrectsForLightTimeToSun()
         Assert.Equal(2461025.630647, Astro.HJD(2461025.625, Math.PI / 2, 20 * Grad), 0.000002)
     End Sub
