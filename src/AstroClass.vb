@@ -158,9 +158,9 @@ Public Class AstroClass
 
     Public Function Rot(ByVal JD, ByVal Latitude, ByVal Longitude, ByVal Deklination, ByVal Rektaszension) As Double
         Dim R, P, V, TSV As Double
-        R = 6378.137 * (0.9983271 + 0.0016764 * Math.Cos(2 * Latitude)) - 0.0000035 * Math.Cos(4 * Latitude) 'Geozentrischer Erdradius
+        R = 6378.137 * (0.9983271 + 0.0016764 * Math.Cos(2 * Latitude) - 0.0000035 * Math.Cos(4 * Latitude)) 'Geozentrischer Erdradius
         P = Math.PI * 2 * R * Math.Cos(Latitude)                                                  'Umfang des Breitenkreises
-        ' 86164.09 s is the sidereal day. At the equator R ≈ 6378.16 km, P ≈ 40075 km and V ≈
+        ' 86164.09 s is the sidereal day. At the equator R = 6378.137 km, P ≈ 40075 km and V ≈
         ' 0.465 km/s.
         V = P / 86164.09                                                                              ' Geschwindigkeit am Beobachtungsort
         TSV = LMST(JD, -Longitude)                                                               'Sternzeit

@@ -42,10 +42,12 @@ Public Class AstroClassTests
     End Sub
 
     <Fact>
-    Public Sub Rot_IsZeroForStarOnMeridian()
+    Public Sub Rot_IsZeroOnMeridianAndFullEquatorSpeedSixHoursEast()
         Dim Longitude As Double = 13 * Grad
-        Dim Rektaszension As Double = Astro.LMST(2461025.625, -Longitude) * Math.PI / 12
-        Assert.Equal(0, Astro.Rot(2461025.625, 48 * Grad, Longitude, 20 * Grad, Rektaszension), 0.000000001)
+        Dim TSV As Double = Astro.LMST(2461025.625, -Longitude)
+        Assert.Equal(0, Astro.Rot(2461025.625, 48 * Grad, Longitude, 20 * Grad, TSV * Math.PI / 12), 0.000000001)
+        ' At the equator R = 6378.137 km; a star 6 h east of the meridian has hour angle -6 h.
+        Assert.Equal(2 * Math.PI * 6378.137 / 86164.09, Astro.Rot(2461025.625, 0, Longitude, 0, (TSV + 6) * Math.PI / 12), 0.0000001)
     End Sub
 
     <Fact>
