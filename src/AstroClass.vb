@@ -79,7 +79,6 @@ Public Class AstroClass
         Dim JD0 As Single
         Dim D As Double
         Dim S0 As Double
-        Dim S1 As Double
         Dim T As Double
         Dim TSV As Double
         ' JD0 is the nearest 0h UT. D is the signed fraction of a day from it, so it can be
@@ -88,7 +87,6 @@ Public Class AstroClass
         D = 2 * Math.PI * (JD - JD0)
         T = (JD0 - T0) / JUL
         S0 = 1.739935934667999 + 628.3319509909095 * T + 0.000006755878646261384 * T * T
-        S1 = S0
         S0 = S0 Mod (2 * Math.PI)
         ' This writes the class field Z, which Koordinaten also fills. Calling LMST between
         ' Koordinaten and the use of its results would corrupt the Sun's Z.
