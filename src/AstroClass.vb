@@ -251,18 +251,18 @@ Public Class AstroClass
         Return B2 / 81.53
     End Function
     Public Function HJD(ByVal JD, ByVal Rektaszension, ByVal Deklination) As Double
-        Dim R, R0 As Double
-        Dim a, F As Double
+        Dim R, Eps As Double
+        Dim a, Bd As Double
         Dim T As Double
-        Dim L2, M As Double
+        Dim W, M As Double
         Dim e As Double
-        Dim C, Wd, Md, O2 As Double
+        Dim C, Wd, Md, Lw As Double
         T = (JD - T0) / JUL
-        L2 = (279.69668 + 36000.76892 * T + 0.0003025 * T * T) Mod 360                     ' Mittlere Länge
-        If L2 < 0 Then
+        W = (279.69668 + 36000.76892 * T + 0.0003025 * T * T) Mod 360                     ' Mittlere Länge
+        If W < 0 Then
 
-            Wd = L2 + 360
-        Else : Wd = L2
+            Wd = W + 360
+        Else : Wd = W
 
 
         End If
@@ -279,20 +279,20 @@ Public Class AstroClass
                 (0.020094 - 0.0001 * T) * Math.Sin(Mat.Rad(2 * Md)) +
                 0.000293 * Math.Sin(Mat.Rad(3 * Md))
         If C < 0 Then
-            F = C + 360
+            Bd = C + 360
         Else
-            F = C
+            Bd = C
         End If
-        O2 = (Wd + F) Mod 360
-        Md = (Md + F) Mod 360
+        Lw = (Wd + Bd) Mod 360
+        Md = (Md + Bd) Mod 360
         R = 1.0000002 * (1 - e ^ 2) / (1 + e * Math.Cos(Mat.Rad(Md)))
-        R0 = 23.452294 - 0.0130125 * T - 0.00000164 * T ^ 2 + 0.000000503 * T ^ 3      ' Neigung der Ekliptik
+        Eps = 23.452294 - 0.0130125 * T - 0.00000164 * T ^ 2 + 0.000000503 * T ^ 3      ' Neigung der Ekliptik
         ' 499.0 s of light time per AU divided by 86400 s is about 0.0057755 d. The correction
         ' therefore stays within about 0.0058 d, roughly 8.3 minutes.
         a = 0.005775518304412128 ' Light-time constant (d/AU)
-        Return JD - (a * R * Math.Cos(Mat.Rad(O2)) * Math.Cos(Rektaszension) * Math.Cos(Deklination) +
-                      a * R * (Math.Sin(Mat.Rad(O2)) * (Math.Sin(Mat.Rad(R0)) * Math.Sin(Deklination) +
-                              Math.Cos(Mat.Rad(R0)) * Math.Cos(Deklination) * Math.Sin(Rektaszension))))
+        Return JD - (a * R * Math.Cos(Mat.Rad(Lw)) * Math.Cos(Rektaszension) * Math.Cos(Deklination) +
+                      a * R * (Math.Sin(Mat.Rad(Lw)) * (Math.Sin(Mat.Rad(Eps)) * Math.Sin(Deklination) +
+                              Math.Cos(Mat.Rad(Eps)) * Math.Cos(Deklination) * Math.Sin(Rektaszension))))
     End Function
     ''' <summary>
     ''' 365.24219572 days is the tropical year, so JD = T0 gives 1900 - 0.313/365.24 ≈ 1899.99914.
