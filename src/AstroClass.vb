@@ -220,7 +220,7 @@ Public Class AstroClass
         Dim lon, pp, a, c, m, v, l, r, b, B2 As Double
         Dim e As Double
         Dim i As Double
-        Dim Omega As Double
+        Dim Anomalie As Double
         Dim Al As Double
         T = (JD - T0) / JUL
         eps = 23.452294 - T * (0.0130125 + T * (0.00000164 - T * 0.000000503))                   ' Erdbahnneigung
@@ -233,9 +233,9 @@ Public Class AstroClass
         pp = Mat.Rad(pp)
         eps = Mat.Rad(eps)
         lon = Mat.Rad(lon)
-        Omega = pp - Al
+        Anomalie = pp - Al                                                              ' Mittlere Anomalie des Mondes
         ' Equation of centre expanded to third order in the eccentricity e.
-        a = Omega + (2 * e - (1 / 4) * e ^ 3) * Math.Sin(Omega) + (5 / 4) * e ^ 2 * Math.Sin(2 * Omega) + ((13 / 12) * e ^ 3 * Math.Sin(3 * Omega))
+        a = Anomalie + (2 * e - (1 / 4) * e ^ 3) * Math.Sin(Anomalie) + (5 / 4) * e ^ 2 * Math.Sin(2 * Anomalie) + ((13 / 12) * e ^ 3 * Math.Sin(3 * Anomalie))
         c = a + Al
         m = 1.0231656038286774 / Math.Sqrt(1 - e ^ 2)
         ' Pole at RA -90° and Dec 90° - eps: equatorial coordinates to ecliptic ones.
